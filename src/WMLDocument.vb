@@ -39,7 +39,7 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 #End Region
 
     Protected Overrides Sub SetTagName(ByRef TagName As String)
-        TagName = "w_body"
+        TagName = "w:wordDocument"
     End Sub
 
 #Region "Document properties"
@@ -622,25 +622,25 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
     End Function
 
     Protected Friend Sub PreserveXMLSpace()
-        Me.Properties.SetValue("", "cAByAGUAcwBlAHIAdgBlAA==")
+        Me.Properties.SetValue("xml:space", StringDecoder.Decode("cAByAGUAcwBlAHIAdgBlAA=="))
     End Sub
 
     Protected Overrides Sub PreRender()
-        Me.Properties.SetValue("xmlns:w", "aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwB3AG8AcgBkAG0AbAA=")
-        Me.Properties.SetValue("xmlns:v", "dQByAG4AOgBzAGMAaABlAG0AYQBzAC0AbQBpAGMAcgBvAHMAbwBmAHQALQBjAG8AbQA6AHYAbQBsAA==")
-        Me.Properties.SetValue("xmlns:w10", "dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA==")
-        Me.Properties.SetValue("xmlns:sl", "aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAHMAYwBoAGUAbQBhAEwAaQBiAHIAYQByAHkALwAyADAAMAAzAC8AYwBvAHIAZQA=")
-        Me.Properties.SetValue("xmlns:ns0", "aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAGEAbQBsAC8AMgAwADAAMQAvAGMAbwByAGUA")
-        Me.Properties.SetValue("xmlns:wsp", "dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA==")
-        Me.Properties.SetValue("w:wsp", "dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA==")
-        Me.Properties.SetValue("w:docId", "dQB1AGkAZAA6AEMAMgBGADQAMQAwADEAMAAtADYANQBCADMALQAxADEAZAAxAC0AQQAyADkARgAtADAAMABBAEEAMAAwAEMAMQA0ADgAOAAyAA==")
-        Me.Properties.SetValue("xmlns:mc", "aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwB3AG8AcgBkAG0AbAAvAHMAcAAyAA==")
-        Me.Properties.SetValue("xmlns:aml", "aHR0cDovL3NjaGVtYXMubWljcm9zb2Z0LmNvbS9hbWwvMjAwMS9jb3Jl")
-        Me.Properties.SetValue("mc:Ignorable", "dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA==")
-        Me.Properties.SetValue("w:conformance", "dQByAG4AOgBzAGMAaABlAG0AYQBzAC0AbQBpAGMAcgBvAHMAbwBmAHQALQBjAG8AbQA6AHMAbQBhAHIAdAB0AGEAZwBzAA==")
-        Me.Properties.SetValue("", "")
-        Me.Properties.SetValue("", "")
-        Me.Properties.SetValue("", "cAByAGUAcwBlAHIAdgBlAA==")
+        Me.Properties.SetValue("xmlns:w", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwB3AG8AcgBkAG0AbAA="))
+        Me.Properties.SetValue("xmlns:v", StringDecoder.Decode("dQByAG4AOgBzAGMAaABlAG0AYQBzAC0AbQBpAGMAcgBvAHMAbwBmAHQALQBjAG8AbQA6AHYAbQBsAA=="))
+        Me.Properties.SetValue("xmlns:w10", StringDecoder.Decode("dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA=="))
+        Me.Properties.SetValue("xmlns:sl", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAHMAYwBoAGUAbQBhAEwAaQBiAHIAYQByAHkALwAyADAAMAAzAC8AYwBvAHIAZQA="))
+        Me.Properties.SetValue("xmlns:ns0", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAGEAbQBsAC8AMgAwADAAMQAvAGMAbwByAGUA"))
+        Me.Properties.SetValue("xmlns:wsp", StringDecoder.Decode("dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA=="))
+        Me.Properties.SetValue("w:wsp", StringDecoder.Decode("dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA=="))
+        Me.Properties.SetValue("w:docId", StringDecoder.Decode("dQB1AGkAZAA6AEMAMgBGADQAMQAwADEAMAAtADYANQBCADMALQAxADEAZAAxAC0AQQAyADkARgAtADAAMABBAEEAMAAwAEMAMQA0ADgAOAAyAA=="))
+        Me.Properties.SetValue("xmlns:mc", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwB3AG8AcgBkAG0AbAAvAHMAcAAyAA=="))
+        Me.Properties.SetValue("xmlns:aml", StringDecoder.Decode("aHR0cDovL3NjaGVtYXMubWljcm9zb2Z0LmNvbS9hbWwvMjAwMS9jb3Jl"))
+        Me.Properties.SetValue("mc:Ignorable", StringDecoder.Decode("dXJuOnNjaGVtYXMtbWljcm9zb2Z0LWNvbTpvZmZpY2U6d29yZA=="))
+        Me.Properties.SetValue("w:conformance", StringDecoder.Decode("dQByAG4AOgBzAGMAaABlAG0AYQBzAC0AbQBpAGMAcgBvAHMAbwBmAHQALQBjAG8AbQA6AHMAbQBhAHIAdAB0AGEAZwBzAA=="))
+        Me.Properties.SetValue("xmlns:o", StringDecoder.Decode("dQByAG4AOgBzAGMAaABlAG0AYQBzAC0AbQBpAGMAcgBvAHMAbwBmAHQALQBjAG8AbQA6AG8AZgBmAGkAYwBlADoAbwBmAGYAaQBjAGUA"))
+        Me.Properties.SetValue("xmlns:wx", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwBhAHUAeABIAGkAbgB0AA=="))
+        Me.Properties.SetValue("xml:space", StringDecoder.Decode("cAByAGUAcwBlAHIAdgBlAA=="))
 
         Dim lWLS As WMLElement = Me.Children.GetElementOfType(New WMLInternal._w_lists, False, False)
         If lWLS IsNot Nothing Then
@@ -669,22 +669,22 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
             Settings.UseEvenAndOddHeaders = Not (lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyTextElement) Is Nothing AndAlso lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyPicture) Is Nothing)
         Next
         If Me.Children.GetElementOfType(New WMLInternal._w_docOleData, False, False) Is Nothing Then
-            Me.Properties.SetValue("dwA6AGUAbQBiAGUAZABkAGUAZABPAGIAagBQAHIAZQBzAGUAbgB0AA==", "")
+            Me.Properties.SetValue(StringDecoder.Decode("dwA6AGUAbQBiAGUAZABkAGUAZABPAGIAagBQAHIAZQBzAGUAbgB0AA=="), "")
         Else
-            Me.Properties.SetValue("dwA6AGUAbQBiAGUAZABkAGUAZABPAGIAagBQAHIAZQBzAGUAbgB0AA==", "eQBlAHMA")
+            Me.Properties.SetValue(StringDecoder.Decode("dwA6AGUAbQBiAGUAZABkAGUAZABPAGIAagBQAHIAZQBzAGUAbgB0AA=="), StringDecoder.Decode("eQBlAHMA"))
         End If
         If Me.Children.GetElementOfType(New WMLInternal._w_docSuppData, False, False) Is Nothing Then
-            Me.Properties.SetValue("dwA6AG0AYQBjAHIAbwBzAFAAcgBlAHMAZQBuAHQA", "")
+            Me.Properties.SetValue(StringDecoder.Decode("dwA6AG0AYQBjAHIAbwBzAFAAcgBlAHMAZQBuAHQA"), "")
         Else
-            Me.Properties.SetValue("dwA6AG0AYQBjAHIAbwBzAFAAcgBlAHMAZQBuAHQA", "eQBlAHMA")
+            Me.Properties.SetValue(StringDecoder.Decode("dwA6AG0AYQBjAHIAbwBzAFAAcgBlAHMAZQBuAHQA"), StringDecoder.Decode("eQBlAHMA"))
         End If
-        Me.Properties.SetValue("dwA6AG8AYwB4AFAAcgBlAHMAZQBuAHQA", "")
+        Me.Properties.SetValue(StringDecoder.Decode("dwA6AG8AYwB4AFAAcgBlAHMAZQBuAHQA"), "")
         MyBase.PreRender()
     End Sub
 
     Private Sub AddBravivelNotes()
         Dim lR As New Random()
-        Dim lMsg As String = "VABoAGkAcwAgAGQAbwBjAHUAbQBlAG4AdAAgAHcAYQBzACAAZwBlAG4AZQByAGEAdABlAGQAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwAIABvAG4AIAB7ADAAfQAjAEUAbQBvAGQAbwB4AC4AVwBvAHIAZABwAHIAbwBjAGUAcwBzAGkAbgBnAE0ATAAgAGMAcgBlAGEAdABlAGQAIAB0AGgAaQBzACAAZABvAGMAdQBtAGUAbgB0ACAAbwBuACAAewAwAH0AIwBEAG8AYwB1AG0AZQBuAHQAIABnAGUAbgBlAHIAYQB0AGUAZAAgAG8AbgAgAHsAMAB9ACAAYgB5ACAARQBtAG8AZABvAHgALgBXAG8AcgBkAHAAcgBvAGMAZQBzAHMAaQBuAGcATQBMACMARQBtAG8AZABvAHgALgBXAG8AcgBkAHAAcgBvAGMAZQBzAHMAaQBuAGcATQBMACAALQAgAHsAMAB9ACMARwBlAG4AZQByAGEAdABpAG8AbgAgAG8AZgAgAHQAaABpAHMAIABkAG8AYwB1AG0AZQBuAHQAIAB3AGEAcwAgAGQAbwBuAGUAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwAIAAtACAAewAwAH0A"
+        Dim lMsg As String = StringDecoder.Decode("VABoAGkAcwAgAGQAbwBjAHUAbQBlAG4AdAAgAHcAYQBzACAAZwBlAG4AZQByAGEAdABlAGQAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwAIABvAG4AIAB7ADAAfQAjAEUAbQBvAGQAbwB4AC4AVwBvAHIAZABwAHIAbwBjAGUAcwBzAGkAbgBnAE0ATAAgAGMAcgBlAGEAdABlAGQAIAB0AGgAaQBzACAAZABvAGMAdQBtAGUAbgB0ACAAbwBuACAAewAwAH0AIwBEAG8AYwB1AG0AZQBuAHQAIABnAGUAbgBlAHIAYQB0AGUAZAAgAG8AbgAgAHsAMAB9ACAAYgB5ACAARQBtAG8AZABvAHgALgBXAG8AcgBkAHAAcgBvAGMAZQBzAHMAaQBuAGcATQBMACMARQBtAG8AZABvAHgALgBXAG8AcgBkAHAAcgBvAGMAZQBzAHMAaQBuAGcATQBMACAALQAgAHsAMAB9ACMARwBlAG4AZQByAGEAdABpAG8AbgAgAG8AZgAgAHQAaABpAHMAIABkAG8AYwB1AG0AZQBuAHQAIAB3AGEAcwAgAGQAbwBuAGUAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwAIAAtACAAewAwAH0A")
         Dim lMsgs() As String = lMsg.Split(New Char() {"#"c})
         Dim lParagraph As New WMLParagraph
         Me.FirstSection.PageHeaderDefaultOrOdd.Paragraphs.Insert(0, lParagraph)
@@ -698,17 +698,17 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         newparagraph.NewLine()
         newparagraph.NewLine()
         lParagraph = Me.Paragraphs.AddNew(False)
-        With lParagraph.AddTextElement("VABoAGkAcwAgAGQAbwBjAHUAbQBlAG4AdAAgAHcAYQBzACAAcAByAG8AYwBlAHMAcwBlAGQAIABhAG4AZAAgAGcAZQBuAGUAcgBhAHQAZQBkACAAYgB5ACAARQBtAG8AZABvAHgALgBXAG8AcgBkAFAAcgBvAGMAZQBzAHMAaQBuAGcATQBMAA==", False)
+        With lParagraph.AddTextElement(StringDecoder.Decode("VABoAGkAcwAgAGQAbwBjAHUAbQBlAG4AdAAgAHcAYQBzACAAcAByAG8AYwBlAHMAcwBlAGQAIABhAG4AZAAgAGcAZQBuAGUAcgBhAHQAZQBkACAAYgB5ACAARQBtAG8AZABvAHgALgBXAG8AcgBkAFAAcgBvAGMAZQBzAHMAaQBuAGcATQBMAA=="), False)
             .Formatting.Bold = WMLBold.bdOn
             .Formatting.FontSize = 12
         End With
-        With lParagraph.AddTextElement("VABvACAAZwBlAHQAIAByAGkAZAAgAG8AZgAgAHQAaABlACAARABFAE0ATwAgAG0AZQBzAHMAYQBnAGUAcwAgAHAAbABlAGEAcwBlACAAdgBpAHMAaQB0ACAA", True)
+        With lParagraph.AddTextElement(StringDecoder.Decode("VABvACAAZwBlAHQAIAByAGkAZAAgAG8AZgAgAHQAaABlACAARABFAE0ATwAgAG0AZQBzAHMAYQBnAGUAcwAgAHAAbABlAGEAcwBlACAAdgBpAHMAaQB0ACAA"), True)
             .Formatting.FontSize = 10
         End With
         With lParagraph.Hyperlinks.AddNew()
-            .SetHyperlinkText("aAB0AHQAcAA6AC8ALwB3AHcAdwAuAGUAbQBvAGQAbwB4AC4AYwBvAG0A")
-            .HRef = "aAB0AHQAcAA6AC8ALwB3AHcAdwAuAGUAbQBvAGQAbwB4AC4AYwBvAG0A"
-            .ScreenTooltip = "RQBtAG8AZABvAHgAIABIAG8AbQBlAHAAYQBnAGUA"
+            .SetHyperlinkText(StringDecoder.Decode("aAB0AHQAcAA6AC8ALwB3AHcAdwAuAGUAbQBvAGQAbwB4AC4AYwBvAG0A"))
+            .HRef = StringDecoder.Decode("aAB0AHQAcAA6AC8ALwB3AHcAdwAuAGUAbQBvAGQAbwB4AC4AYwBvAG0A")
+            .ScreenTooltip = StringDecoder.Decode("RQBtAG8AZABvAHgAIABIAG8AbQBlAHAAYQBnAGUA")
             .TextFormatting.Underline = WMLUnderline.ulSingle
             .TextFormatting.Color.Value = Drawing.Color.Blue
             .TextFormatting.FontSize = 10
@@ -717,11 +717,10 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         Me.FirstSection.Children.Insert(0, New WMLParagraph)
         Me.FirstSection.Children.Insert(0, lParagraph.Clone)
         Me.DocumentProperties.Author = ""
-        Me.DocumentProperties.Description = ("RwBlAG4AZQByAGEAdABlAGQAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwALgAgAA==" & Me.DocumentProperties.Description).TrimEnd("LgAgAA==".ToCharArray)
-        Me.DocumentProperties.Keywords = ("RQBtAG8AZABvAHgALAAgAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwALAAgAA==" & Me.DocumentProperties.Keywords).TrimEnd("LAAgAA==".ToCharArray)
+        Me.DocumentProperties.Description = (StringDecoder.Decode("RwBlAG4AZQByAGEAdABlAGQAIABiAHkAIABFAG0AbwBkAG8AeAAuAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwALgAgAA==") & Me.DocumentProperties.Description).TrimEnd(StringDecoder.Decode("LgAgAA==").ToCharArray)
+        Me.DocumentProperties.Keywords = (StringDecoder.Decode("RQBtAG8AZABvAHgALAAgAFcAbwByAGQAcAByAG8AYwBlAHMAcwBpAG4AZwBNAEwALAAgAA==") & Me.DocumentProperties.Keywords).TrimEnd(StringDecoder.Decode("LAAgAA==").ToCharArray)
 
-        Me.DocumentProperties.Custom.Item("").Value = ""
-        Me.DocumentProperties.Custom.Item("RwBlAG4AZQByAGEAdABlAGQARABhAHQAZQA=").DateValue = Now
+        Me.DocumentProperties.Custom.Item(StringDecoder.Decode("RwBlAG4AZQByAGEAdABlAGQARABhAHQAZQA=")).DateValue = Now
     End Sub
 
     Protected Friend Overrides Sub Render(ByVal StreamWriter As System.IO.TextWriter)
@@ -730,8 +729,8 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         Try
             Me.AddBravivelNotes()
             PreRender()
-            StreamWriter.WriteLine("PAA/AHgAbQBsACAAdgBlAHIAcwBpAG8AbgA9ACIAMQAuADAAIgAgAGUAbgBjAG8AZABpAG4AZwA9ACIAVQBUAEYALQA4ACIAIABzAHQAYQBuAGQAYQBsAG8AbgBlAD0AIgB5AGUAcwAiAD8APgA=")
-            StreamWriter.WriteLine("PAA/AG0AcwBvAC0AYQBwAHAAbABpAGMAYQB0AGkAbwBuACAAcAByAG8AZwBpAGQAPQAiAFcAbwByAGQALgBEAG8AYwB1AG0AZQBuAHQAIgA/AD4A")
+            StreamWriter.WriteLine(StringDecoder.Decode("PAA/AHgAbQBsACAAdgBlAHIAcwBpAG8AbgA9ACIAMQAuADAAIgAgAGUAbgBjAG8AZABpAG4AZwA9ACIAVQBUAEYALQA4ACIAIABzAHQAYQBuAGQAYQBsAG8AbgBlAD0AIgB5AGUAcwAiAD8APgA="))
+            StreamWriter.WriteLine(StringDecoder.Decode("PAA/AG0AcwBvAC0AYQBwAHAAbABpAGMAYQB0AGkAbwBuACAAcAByAG8AZwBpAGQAPQAiAFcAbwByAGQALgBEAG8AYwB1AG0AZQBuAHQAIgA/AD4A"))
             MyBase.Render(StreamWriter)
         Finally
             EndUpdating(False)
@@ -830,12 +829,12 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
             HttpResponse.ClearContent()
             HttpResponse.ClearHeaders()
 
-            HttpResponse.ContentType = "YQBwAHAAbABpAGMAYQB0AGkAbwBuAC8AbQBzAHcAbwByAGQA"
+            HttpResponse.ContentType = StringDecoder.Decode("YQBwAHAAbABpAGMAYQB0AGkAbwBuAC8AbQBzAHcAbwByAGQA")
             Select Case OpenType
                 Case WMLDocumentWebOpenMode.attachment
                     HttpResponse.AddHeader("Content-Disposition", "attachment; filename=" & Path.GetFileName(AttachmentFileName))
                 Case WMLDocumentWebOpenMode.inBrowser
-                    HttpResponse.AddHeader("Content-Disposition", "aQBuAGwAaQBuAGUAOwAgAGYAaQBsAGUAbgBhAG0AZQA9AA==" & Path.GetFileName(AttachmentFileName))
+                    HttpResponse.AddHeader("Content-Disposition", StringDecoder.Decode("aQBuAGwAaQBuAGUAOwAgAGYAaQBsAGUAbgBhAG0AZQA9AA==") & Path.GetFileName(AttachmentFileName))
             End Select
             HttpResponse.BinaryWrite(lBytes)
             HttpResponse.End()

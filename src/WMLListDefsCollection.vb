@@ -49,9 +49,9 @@ Public Class WMLListDefsCollection
     ''' </summary>
     Private Sub InitNewList(ByVal ld As WMLListDef)
         Dim e1, e2 As WMLElement
-        e1 = Me.BaseElements.GetElementOfType(New _w_list, "", ld.ID.ToString, False, True, False)
+        e1 = Me.BaseElements.GetElementOfType(New _w_list, "w:ilfo", ld.ID.ToString, False, True, False)
         e2 = e1.Children.GetElementOfType(New _w_ilst, True, False)
-        e2.Properties.SetValue("", ld.ID.ToString)
+        e2.Properties.SetValue("w:val", ld.ID.ToString)
     End Sub
 
     ''' <summary>
@@ -61,7 +61,7 @@ Public Class WMLListDefsCollection
     Protected Overrides Sub RefreshCollection()
         Dim c = Me.BaseElements.GetElementsOfType(New WMLListDef)
         If c IsNot Nothing Then
-            FInnerList.AddRange(c)
+            FList.AddRange(c)
         End If
     End Sub
 

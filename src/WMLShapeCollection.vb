@@ -43,7 +43,6 @@ Public Class WMLShapeCollection
     ''' <remarks></remarks>
     Public Sub Insert(ByVal Index As Integer, ByVal Shape As WMLPicture)
         Me.BaseInsert(Index, Shape)
-        FList.Insert(Index, Shape)
     End Sub
 
     ''' <summary>

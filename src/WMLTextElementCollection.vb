@@ -127,7 +127,7 @@ Public Class WMLTextElementCollection : Inherits WMLCollection : Implements IWML
     End Function
 
     Public Function ConvertTextToTextElements(ByVal TextToMatch As String, ByVal MatchCaseSensitive As Boolean) As WMLTextElement()
-        Dim MatchingTextElements As WMLTextElement() = GetAllByText(TextToMatch, MatchCaseSensitive, 0)
+        Dim MatchingTextElements As WMLTextElement() = GetAllByText(TextToMatch, Not MatchCaseSensitive, 0)
         Dim NewUnsplitTextElementsCol As New ArrayList
         For Each MyTextElement As WMLTextElement In MatchingTextElements
             ' Each matching element returns its own pieces; they are joined in collection order.
