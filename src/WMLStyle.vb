@@ -6,6 +6,17 @@ Imports Bravivel.WordProcessingML.BaseElements.WMLInternal
 <Serializable()> _
 Public Class WMLStyle : Inherits WMLElement
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>The same style as RawStyle: both share its attributes and children.</summary>
+    Protected Sub New(ByVal RawStyle As WMLStyle)
+        MyBase.New()
+        Properties = RawStyle.Properties
+        Children = RawStyle.Children
+    End Sub
+
     Protected Overrides Sub SetTagName(ByRef TagName As String)
         TagName = "w:style"
     End Sub
@@ -85,9 +96,7 @@ End Class
 Public Class WMLParagraphStyle : Inherits WMLStyle
 
     Public Sub New(ByVal RawStyle As WMLStyle)
-        MyBase.New()
-        Properties = RawStyle.Properties
-        Children = RawStyle.Children
+        MyBase.New(RawStyle)
     End Sub
 
 End Class
@@ -96,9 +105,7 @@ End Class
 Public Class WMLCharacterStyle : Inherits WMLStyle
 
     Public Sub New(ByVal RawStyle As WMLStyle)
-        MyBase.New()
-        Properties = RawStyle.Properties
-        Children = RawStyle.Children
+        MyBase.New(RawStyle)
     End Sub
 
 End Class
@@ -107,9 +114,7 @@ End Class
 Public Class WMLTableStyle : Inherits WMLStyle
 
     Public Sub New(ByVal RawStyle As WMLStyle)
-        MyBase.New()
-        Properties = RawStyle.Properties
-        Children = RawStyle.Children
+        MyBase.New(RawStyle)
     End Sub
 
 End Class
