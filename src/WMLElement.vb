@@ -55,13 +55,18 @@ Public MustInherit Class WMLElement
     ''' </summary>
     Protected Friend ReadOnly Property _paragraph() As WMLParagraph
         Get
-            Dim lElement As WMLElement = Me
-            Do While lElement IsNot Nothing AndAlso Not TypeOf lElement Is WMLParagraph
-                lElement = lElement.FParent
-            Loop
-            Return lElement
+            Return Nearest(GetType(WMLParagraph))
         End Get
     End Property
+
+    ''' <summary>The nearest element of that type among this element and its ancestors, or Nothing.</summary>
+    Friend Function Nearest(ByVal ElementType As Type) As WMLElement
+        Dim lElement As WMLElement = Me
+        Do While lElement IsNot Nothing AndAlso Not ElementType.IsInstanceOfType(lElement)
+            lElement = lElement.FParent
+        Loop
+        Return lElement
+    End Function
 
     Public Overridable Sub Remove()
         If FParent IsNot Nothing Then FParent.Children.Remove(Me, True)

@@ -190,12 +190,9 @@ Public Class WMLElementRange
     End Sub
 
     Protected Overrides Sub RefreshCollection()
-        Dim doc As WMLElement = StartElement
-        Do While doc IsNot Nothing AndAlso Not TypeOf doc Is WMLDocument
-            doc = doc.Parent
-        Loop
+        Dim doc As WMLDocument = StartElement.Nearest(GetType(WMLDocument))
         If doc Is Nothing Then Exit Sub
-        Dim x = CType(doc, WMLDocument).GetElementsRecursiveBetweenElements(StartElement, EndElement)
+        Dim x = doc.GetElementsRecursiveBetweenElements(StartElement, EndElement)
         If x IsNot Nothing Then
             Me.FList.AddRange(x)
         End If

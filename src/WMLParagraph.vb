@@ -40,11 +40,8 @@ Public Class WMLParagraph : Inherits WMLElement : Implements IWMLTextReplacer
         lRun.Children.Add(lText)
         Children.Add(lRun)
         If PreserveSpace Then
-            Dim lAncestor As WMLElement = Parent
-            Do While lAncestor IsNot Nothing AndAlso Not TypeOf lAncestor Is WMLDocument
-                lAncestor = lAncestor.Parent
-            Loop
-            If lAncestor IsNot Nothing Then CType(lAncestor, WMLDocument).PreserveXMLSpace()
+            Dim lDocument As WMLDocument = Nearest(GetType(WMLDocument))
+            If lDocument IsNot Nothing Then lDocument.PreserveXMLSpace()
         End If
         Return lText
     End Function

@@ -129,9 +129,9 @@ Public Class WMLTableRowCell : Inherits WMLElement : Implements IWMLParagraphCon
         Set(ByVal value As Boolean)
             Formatting.SetChild(New _w_hmerge, value)
             If value Then
-                Dim lIndex As Integer = CellIndex
-                Dim lMergeType As String = "restart"
                 Dim lCells As IList = Parent.Children.GetElementsOfType(Me)
+                Dim lIndex As Integer = lCells.IndexOf(Me)
+                Dim lMergeType As String = "restart"
                 If lIndex > 0 AndAlso CType(lCells(lIndex - 1), WMLTableRowCell).MergedHorizontal Then lMergeType = "continue"
                 Formatting.Children.GetElementOfType(New _w_hmerge, False, False).Properties.SetValue("w:val", lMergeType)
             End If
