@@ -202,11 +202,11 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
                 Me.Children.Add(lElement.CloneInternal)
             Next
         End If
-        If SourceDocument.Settings.SpellingErrorsState = WMLProofingState.clean Then
-            Me.Settings.SpellingErrorsState = WMLProofingState.clean
+        If SourceDocument.Settings.SpellingErrorsState = WMLProofingState.dirty Then
+            Me.Settings.SpellingErrorsState = WMLProofingState.dirty
         End If
-        If SourceDocument.Settings.GrammarErrorsState = WMLProofingState.clean Then
-            Me.Settings.GrammarErrorsState = WMLProofingState.clean
+        If SourceDocument.Settings.GrammarErrorsState = WMLProofingState.dirty Then
+            Me.Settings.GrammarErrorsState = WMLProofingState.dirty
         End If
         lAllImages = SourceDocument.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
         Dim lAllImagesAtAppendDoc As ICollection = Me.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
@@ -662,12 +662,14 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         Dim lLastLoopIndex As Integer = Sections.Count
         Dim lVerifyPicture As New WMLPicture
         Dim lVerifyTextElement As New WMLTextElement
+        Dim lUseEvenAndOddHeaders As Boolean
         For Each lSection As WMLSection In Sections
             lSection.CheckSectPr()
             Dim lSectSettings As WMLSectionSettings = lSection.Settings
             lSectSettings.UsesTitlePage = Not (lSection.PageHeaderFirst.Children.GetElementOfTypeRecursive(lVerifyTextElement) Is Nothing AndAlso lSection.PageHeaderFirst.Children.GetElementOfTypeRecursive(lVerifyPicture) Is Nothing)
-            Settings.UseEvenAndOddHeaders = Not (lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyTextElement) Is Nothing AndAlso lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyPicture) Is Nothing)
+            lUseEvenAndOddHeaders = lUseEvenAndOddHeaders Or Not (lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyTextElement) Is Nothing AndAlso lSection.PageHeaderEven.Children.GetElementOfTypeRecursive(lVerifyPicture) Is Nothing)
         Next
+        Settings.UseEvenAndOddHeaders = lUseEvenAndOddHeaders
         If Me.Children.GetElementOfType(New WMLInternal._w_docOleData, False, False) Is Nothing Then
             Me.Properties.SetValue(StringDecoder.Decode("dwA6AGUAbQBiAGUAZABkAGUAZABPAGIAagBQAHIAZQBzAGUAbgB0AA=="), "")
         Else

@@ -68,6 +68,7 @@ Public Class CreateAndSaveTests
         Assert.Equal(WMLSectionType.continuous, lLast.Settings.Type)
         lFirst.PageHeaderDefaultOrOdd.Paragraphs.AddNew().AddTextElement("Header text", False)
         lFirst.PageFooterDefaultOrOdd.Paragraphs.AddNew().AddTextElement("Footer text", False)
+        lFirst.PageHeaderEven.Paragraphs.AddNew().AddTextElement("Even header", False)
 
         Dim lSections As XmlNodeList = Find(Rendered(lDocument), "wx:sect")
         Assert.Equal(4, lSections.Count)
@@ -75,6 +76,7 @@ Public Class CreateAndSaveTests
         Dim lHeader As XmlNode = Find(lSections(1), "w:hdr").Cast(Of XmlElement).Single(Function(h) h.GetAttribute("w:type") = "odd")
         Assert.Contains("Header text", Texts(lHeader))
         Assert.Contains("Footer text", Texts(FindOne(lSections(1), "w:ftr")))
+        Assert.True(lDocument.Settings.UseEvenAndOddHeaders)
     End Sub
 
     <Fact>
