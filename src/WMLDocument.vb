@@ -265,7 +265,7 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
                 Me.FontDefs.Add(lImportFontDef.CloneInternal)
             End If
         Next
-        Me.FontDefs.DefaultFontName = SourceDocument.FontDefs.DefaultFontName
+        If SourceDocument.FontDefs.DefaultFontName <> "" Then Me.FontDefs.DefaultFontName = SourceDocument.FontDefs.DefaultFontName
         CopyDocumentLevelData(SourceDocument)
     End Sub
 

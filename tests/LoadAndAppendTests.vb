@@ -76,6 +76,7 @@ Public Class LoadAndAppendTests
         Assert.Equal(WMLSectionType.next_page, lDocument.LastSection.Settings.Type)
         Assert.NotNull(lDocument.Styles.GetStyleByID("Quote"))
         Assert.NotNull(lDocument.FontDefs.GetByName("Courier"))
+        Assert.Equal("Georgia", lDocument.FontDefs.DefaultFontName)
 
         Dim lXml As XmlDocument = Rendered(lDocument)
         Assert.Contains("Appended", Texts(Find(lXml, "wx:sect")(2)))
