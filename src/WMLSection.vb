@@ -115,14 +115,11 @@ Public Class WMLSectionSettings : Inherits WMLElement
 
 End Class
 
+''' <summary>What a page header and a page footer share: the paragraphs they hold.</summary>
 <Serializable()> _
-Public Class WMLHeader : Inherits WMLElement : Implements IWMLParagraphContainer
+Public MustInherit Class WMLHeaderFooter : Inherits WMLElement : Implements IWMLParagraphContainer
 
     Private _Paragraphs As WMLParagraphCollection
-
-    Protected Overrides Sub SetTagName(ByRef TagName As String)
-        TagName = "w:hdr"
-    End Sub
 
     Public ReadOnly Property Paragraphs() As WMLParagraphCollection
         Get
@@ -144,30 +141,20 @@ Public Class WMLHeader : Inherits WMLElement : Implements IWMLParagraphContainer
 End Class
 
 <Serializable()> _
-Public Class WMLFooter : Inherits WMLElement : Implements IWMLParagraphContainer
+Public Class WMLHeader : Inherits WMLHeaderFooter
 
-    Private _Paragraphs As WMLParagraphCollection
+    Protected Overrides Sub SetTagName(ByRef TagName As String)
+        TagName = "w:hdr"
+    End Sub
+
+End Class
+
+<Serializable()> _
+Public Class WMLFooter : Inherits WMLHeaderFooter
 
     Protected Overrides Sub SetTagName(ByRef TagName As String)
         TagName = "w:ftr"
     End Sub
-
-    Public ReadOnly Property Paragraphs() As WMLParagraphCollection
-        Get
-            If _Paragraphs Is Nothing Then _Paragraphs = New WMLParagraphCollection(Children, False)
-            Return _Paragraphs
-        End Get
-    End Property
-
-    Public ReadOnly Property FirstParagraph(Optional ByVal ForceIfNotExists As Boolean = False) As WMLParagraph Implements IWMLParagraphContainer.FirstParagraph
-        Get
-            Return Children.GetElementOfType(New WMLParagraph, ForceIfNotExists, True)
-        End Get
-    End Property
-
-    Private Function GetDirectReference() As WMLCollection Implements IWMLParagraphContainer.GetDirectReference
-        Return _Paragraphs
-    End Function
 
 End Class
 
