@@ -83,18 +83,18 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 
 #Region "Work with Bookmarks"
 
-    Private Function GetElementFullRecursiveText(ByVal BaseElement As WMLElement) As System.Collections.ArrayList
+    Private Function GetAllDescendants(ByVal BaseElement As WMLElement) As System.Collections.ArrayList
         Dim lResult As New System.Collections.ArrayList
         Dim lChildElement As WMLElement
         For Each lChildElement In BaseElement.Children
             lResult.Add(lChildElement)
-            lResult.AddRange(GetElementFullRecursiveText(lChildElement))
+            lResult.AddRange(GetAllDescendants(lChildElement))
         Next
         Return lResult
     End Function
 
     Protected Friend Function GetElementsRecursiveBetweenElements(ByVal StartElem As WMLElement, ByVal EndElem As WMLElement) As System.Collections.ICollection
-        Dim lAllRecNodes As System.Collections.ArrayList = GetElementFullRecursiveText(body)
+        Dim lAllRecNodes As System.Collections.ArrayList = GetAllDescendants(body)
         Dim lStartIndex As Integer = lAllRecNodes.IndexOf(StartElem)
         Dim lEndIndex As Integer = lAllRecNodes.IndexOf(EndElem)
         lStartIndex += 1
@@ -196,9 +196,9 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 #Region "Methods for work with doc parts"
 
     Private Sub CopyDocumentLevelData(ByVal SourceDocument As WMLDocument)
-        Dim lAllImages As ICollection = SourceDocument.Children.GetElementsOfType(New WMLInternal._w_docOleData)
-        If lAllImages IsNot Nothing AndAlso Me.Children.GetElementOfType(New WMLInternal._w_docOleData, False, False) Is Nothing Then
-            For Each lElement As WMLElement In lAllImages
+        Dim lSourceElements As ICollection = SourceDocument.Children.GetElementsOfType(New WMLInternal._w_docOleData)
+        If lSourceElements IsNot Nothing AndAlso Me.Children.GetElementOfType(New WMLInternal._w_docOleData, False, False) Is Nothing Then
+            For Each lElement As WMLElement In lSourceElements
                 Me.Children.Add(lElement.CloneInternal)
             Next
         End If
@@ -208,23 +208,23 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         If SourceDocument.Settings.GrammarErrorsState = WMLProofingState.dirty Then
             Me.Settings.GrammarErrorsState = WMLProofingState.dirty
         End If
-        lAllImages = SourceDocument.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
-        Dim lAllImagesAtAppendDoc As ICollection = Me.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
-        If lAllImages IsNot Nothing Then
-            Dim lIsNewImage As Boolean
-            For Each lElement As WMLElement In lAllImages
-                lIsNewImage = True
-                If lAllImagesAtAppendDoc IsNot Nothing Then
+        lSourceElements = SourceDocument.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
+        Dim lExistingSmartTagTypes As ICollection = Me.Children.GetElementsOfType(New WMLInternal._o_SmartTagType)
+        If lSourceElements IsNot Nothing Then
+            Dim lIsNewSmartTagType As Boolean
+            For Each lElement As WMLElement In lSourceElements
+                lIsNewSmartTagType = True
+                If lExistingSmartTagTypes IsNot Nothing Then
                     Dim lURI As String = lElement.Properties.GetValue("uri")
                     Dim lExistElement As WMLElement
-                    For Each lExistElement In lAllImagesAtAppendDoc
+                    For Each lExistElement In lExistingSmartTagTypes
                         If lExistElement.Properties.GetValue("uri") = lURI Then
-                            lIsNewImage = False
+                            lIsNewSmartTagType = False
                             Exit For
                         End If
                     Next
                 End If
-                If lIsNewImage = True Then
+                If lIsNewSmartTagType = True Then
                     Children.Add(lElement.CloneInternal)
                 End If
             Next
@@ -356,15 +356,13 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 
     Public ReadOnly Property LastTable() As WMLTable Implements IWMLTableContainer.LastTable
         Get
-            If Me.Tables.Last IsNot Nothing Then Return Me.Tables.Last
-            Return Nothing
+            Return Me.Tables.Last
         End Get
     End Property
 
     Public ReadOnly Property FirstTable() As WMLTable Implements IWMLTableContainer.FirstTable
         Get
-            If Me.Tables.First IsNot Nothing Then Return Me.Tables.First
-            Return Nothing
+            Return Me.Tables.First
         End Get
     End Property
 
@@ -438,7 +436,7 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
             Dim lAllItems As ICollection = Me.Children.GetElementsOfTypeRecursive(New WMLPicture)
             If lAllItems IsNot Nothing Then
                 Dim lList As New System.Collections.ArrayList(lAllItems)
-                Return CType(lList.ToArray(New WMLPicture().GetType), WMLPicture())
+                Return CType(lList.ToArray(GetType(WMLPicture)), WMLPicture())
             Else
                 Return Nothing
             End If
@@ -447,13 +445,12 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 
     Public Shadows Property DefaultParagraphStyle() As WMLParagraphStyle
         Get
-            Dim lResult As WMLParagraphStyle = Nothing
             For Each lStyle As WMLParagraphStyle In Me.ParagraphStyles
                 If lStyle.IsDefault Then
                     Return lStyle
                 End If
             Next
-            Return lResult
+            Return Nothing
         End Get
         Set(ByVal value As WMLParagraphStyle)
             Dim lStyle As WMLParagraphStyle
@@ -493,13 +490,12 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 
     Public Shadows Property DefaultTableStyle() As WMLTableStyle
         Get
-            Dim lResult As WMLTableStyle = Nothing
             For Each lStyle As WMLTableStyle In Me.TableStyles
                 If lStyle.IsDefault Then
                     Return lStyle
                 End If
             Next
-            Return lResult
+            Return Nothing
         End Get
         Set(ByVal value As WMLTableStyle)
             Dim lStyle As WMLTableStyle
@@ -642,14 +638,14 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
         Me.Properties.SetValue("xmlns:wx", StringDecoder.Decode("aAB0AHQAcAA6AC8ALwBzAGMAaABlAG0AYQBzAC4AbQBpAGMAcgBvAHMAbwBmAHQALgBjAG8AbQAvAG8AZgBmAGkAYwBlAC8AdwBvAHIAZAAvADIAMAAwADMALwBhAHUAeABIAGkAbgB0AA=="))
         Me.Properties.SetValue("xml:space", StringDecoder.Decode("cAByAGUAcwBlAHIAdgBlAA=="))
 
-        Dim lWLS As WMLElement = Me.Children.GetElementOfType(New WMLInternal._w_lists, False, False)
-        If lWLS IsNot Nothing Then
-            Dim lListBulletsPictures As ICollection = lWLS.Children.GetElementsOfType(New WMLListBulletPicture)
+        Dim lLists As WMLElement = Me.Children.GetElementOfType(New WMLInternal._w_lists, False, False)
+        If lLists IsNot Nothing Then
+            Dim lListBulletsPictures As ICollection = lLists.Children.GetElementsOfType(New WMLListBulletPicture)
             If lListBulletsPictures IsNot Nothing Then
                 Dim lElem As WMLElement
                 For Each lElem In lListBulletsPictures
                     lElem.Remove()
-                    lWLS.Children.Insert(0, lElem)
+                    lLists.Children.Insert(0, lElem)
                 Next
             End If
         End If
@@ -658,8 +654,6 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
             Children.Remove(lBody, False)
             Children.Add(lBody)
         End If
-        Dim lLastSection As WMLSection = Me.LastSection
-        Dim lLastLoopIndex As Integer = Sections.Count
         Dim lVerifyPicture As New WMLPicture
         Dim lVerifyTextElement As New WMLTextElement
         Dim lUseEvenAndOddHeaders As Boolean
@@ -767,18 +761,14 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
             Dim lByteBuffer(CInt(lStream.Length) - 1) As Byte
             lStream.Position = 0
             lStream.Read(lByteBuffer, 0, lByteBuffer.Length)
-            Dim lResult As New System.Text.StringBuilder(System.Text.Encoding.UTF8.GetChars(lByteBuffer))
-            Return lResult
+            Return New System.Text.StringBuilder(System.Text.Encoding.UTF8.GetChars(lByteBuffer))
         Finally
             lStream.Close()
         End Try
     End Function
 
     Public Overridable Function RenderAsString() As String
-        Dim lSB As System.Text.StringBuilder = Me.RenderAsStringBuilder
-        Dim lResult As String
-        lResult = lSB.ToString
-        Return lResult
+        Return Me.RenderAsStringBuilder.ToString
     End Function
 
     Public Function ElementCount() As Long
@@ -933,14 +923,14 @@ Public Class WMLDocument : Inherits WMLElement : Implements IWMLFontDefContainer
 
 #End Region
 
-#Region "IWMLComplexFormFieldCollection implementation"
+#Region "IWMLComplexFieldCollection implementation"
 
-    Protected Friend Function GetDirectReferenceComplexFormFields() As WMLCollection
+    Protected Friend Function GetDirectReferenceComplexFields() As WMLCollection
         Return Nothing
     End Function
 
     Private Function IWMLComplexFieldCollection_GetDirectReference() As WMLCollection Implements IWMLComplexFieldCollection.GetDirectReference
-        Return Me.GetDirectReferenceComplexFormFields()
+        Return Me.GetDirectReferenceComplexFields()
     End Function
 
 #End Region
