@@ -11,7 +11,7 @@ Namespace BaseElements
     Inherits WMLElementAttributeList
 
     Private fPropertyName As String
-    Private WMLElementAttributeList As WMLElementAttributeList
+    Private FSourceProperties As WMLElementAttributeList
     ''' <summary>
     ''' True while parsing so SetValue does not rewrite the source attribute midway through the
     ''' loop.
@@ -21,7 +21,7 @@ Namespace BaseElements
       MyBase.New()
 
       fPropertyName = PropName
-      WMLElementAttributeList = SourceProps
+      FSourceProperties = SourceProps
       ExtractCompositeProperty()
     End Sub
 
@@ -36,12 +36,12 @@ Namespace BaseElements
       Dim delimChars() As Char = {";"c}
       Dim propChars() As Char = {":"c}
 
-      If WMLElementAttributeList.KeyExists(fPropertyName) Then
+      If FSourceProperties.KeyExists(fPropertyName) Then
         FUpdatingFromXMLString = True
 
         Try
           ' Get the property value
-          propval = WMLElementAttributeList.GetValue((fPropertyName))
+          propval = FSourceProperties.GetValue(fPropertyName)
 
           ' Split the properties
           ArrCompositeProps = propval.Split(delimChars, StringSplitOptions.RemoveEmptyEntries)
@@ -69,7 +69,7 @@ Namespace BaseElements
     Protected Friend Overrides Sub SetValue(ByVal Key As String, ByVal Value As String)
       MyBase.SetValue(Key, Value)
       If Not FUpdatingFromXMLString Then
-        WMLElementAttributeList.SetValue(fPropertyName, Me.CompositeValue)
+        FSourceProperties.SetValue(fPropertyName, Me.CompositeValue)
       End If
 
     End Sub

@@ -168,7 +168,7 @@ Namespace BaseElements
     ''' </summary>
     Protected Friend Function GetCompositeValue(ByVal MainKey As String, ByVal SubKey As String) As String
       Dim index As Integer
-      Dim CompositeProperty As Object
+      Dim CompositeProperty As WMLCompositeProperty
       Dim retval As String = Nothing
 
       index = FKeys.IndexOf(MainKey)
@@ -179,7 +179,7 @@ Namespace BaseElements
           FCompositeProperties(index) = CompositeProperty
         End If
 
-        retval = DirectCast(CompositeProperty, WMLCompositeProperty).GetValue(SubKey)
+        retval = CompositeProperty.GetValue(SubKey)
       End If
 
       GetCompositeValue = retval
@@ -195,7 +195,7 @@ Namespace BaseElements
 
     Protected Friend Sub SetCompositeValue(ByVal MainKey As String, ByVal SubKey As String, ByVal Value As String)
       Dim index As Integer
-      Dim CompositeProperty As Object
+      Dim CompositeProperty As WMLCompositeProperty
 
       index = FKeys.IndexOf(MainKey)
       If index < 0 Then
@@ -214,13 +214,13 @@ Namespace BaseElements
 
         ' The composite writes its rebuilt string back through SetValue. That clears this cache
         ' slot, so the next access parses the stored string again.
-        DirectCast(CompositeProperty, WMLCompositeProperty).SetValue(SubKey, Value)
+        CompositeProperty.SetValue(SubKey, Value)
       End If
     End Sub
 
     Protected Friend Sub RemoveCompositeValue(ByVal MainKey As String, ByVal SubKey As String)
       Dim index As Integer
-      Dim CompositeProperty As Object
+      Dim CompositeProperty As WMLCompositeProperty
 
       index = FKeys.IndexOf(MainKey)
       If index >= 0 Then
@@ -230,17 +230,13 @@ Namespace BaseElements
           FCompositeProperties(index) = CompositeProperty
         End If
 
-        Dim WMLCP As WMLCompositeProperty
-        WMLCP = DirectCast(CompositeProperty, WMLCompositeProperty)
-
-        index = WMLCP.FKeys.IndexOf(SubKey)
+        index = CompositeProperty.FKeys.IndexOf(SubKey)
         If index >= 0 Then
           ' Removing by index skips the composite's SetValue write-back, so the string is rebuilt
           ' explicitly next. Removing the last sub key leaves the main key present with "".
-          WMLCP.RemovePropertyByIndex(index)
-          SetValue(MainKey, WMLCP.CompositeValue())
+          CompositeProperty.RemovePropertyByIndex(index)
+          SetValue(MainKey, CompositeProperty.CompositeValue())
         End If
-        WMLCP = Nothing
       End If
     End Sub
 
@@ -280,9 +276,8 @@ Namespace BaseElements
     ''' </summary>
     Protected Friend Function GetKeys() As String()
       Dim keylist As New ArrayList(FKeys)
-      Dim dummy As String = ""
 
-      GetKeys = CType(keylist.ToArray(dummy.GetType), String())
+      GetKeys = CType(keylist.ToArray(GetType(String)), String())
     End Function
 
 
