@@ -48,10 +48,10 @@ Public Class WMLListDefsCollection
     ''' Initializes a new list and adds relevant resources.
     ''' </summary>
     Private Sub InitNewList(ByVal ld As WMLListDef)
-        Dim e1, e2 As WMLElement
-        e1 = Me.BaseElements.GetElementOfType(New _w_list, "w:ilfo", ld.ID.ToString, False, True, False)
-        e2 = e1.Children.GetElementOfType(New _w_ilst, True, False)
-        e2.Properties.SetValue("w:val", ld.ID.ToString)
+        Dim lList, lListDefReference As WMLElement
+        lList = Me.BaseElements.GetElementOfType(New _w_list, "w:ilfo", ld.ID.ToString, False, True, False)
+        lListDefReference = lList.Children.GetElementOfType(New _w_ilst, True, False)
+        lListDefReference.Properties.SetValue("w:val", ld.ID.ToString)
     End Sub
 
     ''' <summary>

@@ -131,7 +131,7 @@ Public Class WMLParagraphCollection
             End If
             tIndex += 1
         Next
-        Return DirectCast(listArray.ToArray(New WMLParagraph().GetType), WMLParagraph())
+        Return DirectCast(listArray.ToArray(GetType(WMLParagraph)), WMLParagraph())
     End Function
 
 #End Region

@@ -58,7 +58,7 @@ Public Class WMLRunCollection
                 al.Add(nr)
             End If
         Next
-        Return DirectCast(al.ToArray(New WMLRunElement().GetType), WMLRunElement())
+        Return DirectCast(al.ToArray(GetType(WMLRunElement)), WMLRunElement())
     End Function
 
 #End Region

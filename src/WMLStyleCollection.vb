@@ -76,7 +76,6 @@ Public Class WMLStyleCollection
     ''' <param name="NewStyleID">Specifies a style ID or leave empty and the style ID will be set to "StyleX", where X is the total amount of list members</param>
     ''' <remarks></remarks>
     Protected Friend Function AddNew(ByVal StyleType As WMLStyleType, Optional ByVal NewStyleID As String = "") As WMLStyle
-        Dim ns As WMLStyle = Nothing
         Dim rns As New WMLStyle
 
         rns._StyleType = StyleType
@@ -91,7 +90,7 @@ Public Class WMLStyleCollection
         End Select
 
         If cst Is Nothing Then
-            Return ns
+            Return Nothing
         End If
 
         If NewStyleID <> "" Then

@@ -64,7 +64,6 @@ Public Class WMLTableColumnCollection
     ''' <param name="Index">Where does the cell get inserted. If it is negative, the cell is added to the end of the collection.</param>
     ''' <remarks></remarks>
     Private Sub AddCell(ByVal Index As Integer)
-        Dim cnt As Integer = Me.Count
         Dim r As WMLTableRow
         For Each r In FTable.Rows
             Do While r.Cells.Count < Me.Count

@@ -67,13 +67,12 @@ Public Class WMLTableRowCellCollection
     ''' </summary>
     Protected Overrides Sub RefreshCollection()
         If RetrieveAllCells = True Then
-            Dim x, r As System.Collections.ICollection
+            Dim x As System.Collections.ICollection
             Dim Row As WMLTableRow
             x = Me.BaseElements.GetElementsOfTypeRecursive(New WMLTableRow)
             If x IsNot Nothing Then
                 For Each Row In x
-                    r = Row.Cells
-                    Me.FList.AddRange(r)
+                    Me.FList.AddRange(Row.Cells)
                 Next
             End If
         Else
@@ -122,8 +121,7 @@ Public Class WMLTableRowCellCollection
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub MergeAllHorizontal()
-        If Me.Count <= 0 Then
-        Else
+        If Me.Count > 0 Then
             Me.MergeHorizontal(0, Me.Count - 1)
         End If
     End Sub
@@ -152,8 +150,7 @@ Public Class WMLTableRowCellCollection
         Dim fmt As WMLTableRowCellFormatting
 
         For Each cl In FList
-            If Cell Is cl Then
-            Else
+            If Cell IsNot cl Then
                 fmt = CType(Cell.Formatting.CloneInternal, WMLTableRowCellFormatting)
                 cl.SetFormatting(fmt)
             End If

@@ -17,7 +17,7 @@ Public Class WMLTabs : Inherits WMLCollection
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal index As Integer) As WMLTab
         Get
-            Return Flist(index)
+            Return FList(index)
         End Get
     End Property
 

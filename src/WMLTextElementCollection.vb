@@ -113,7 +113,7 @@ Public Class WMLTextElementCollection : Inherits WMLCollection : Implements IWML
         For Each MyTextElement As WMLTextElement In FList.GetRange(StartIndex, FList.Count - StartIndex)
             If MyTextElement.Text.IndexOf(Text, SearchOption) >= 0 Then AllTextElements.Add(MyTextElement)
         Next
-        Return CType(AllTextElements.ToArray(New WMLTextElement().GetType()), WMLTextElement())
+        Return CType(AllTextElements.ToArray(GetType(WMLTextElement)), WMLTextElement())
     End Function
 
     Public Function GetByText(ByVal Text As String, ByVal SearchCaseInSensitive As Boolean, ByVal StartIndex As Integer) As WMLTextElement
@@ -128,12 +128,12 @@ Public Class WMLTextElementCollection : Inherits WMLCollection : Implements IWML
 
     Public Function ConvertTextToTextElements(ByVal TextToMatch As String, ByVal MatchCaseSensitive As Boolean) As WMLTextElement()
         Dim MatchingTextElements As WMLTextElement() = GetAllByText(TextToMatch, Not MatchCaseSensitive, 0)
-        Dim NewUnsplitTextElementsCol As New ArrayList
+        Dim SplitTextElements As New ArrayList
         For Each MyTextElement As WMLTextElement In MatchingTextElements
-            ' Each matching element returns its own pieces; they are joined in collection order.
-            NewUnsplitTextElementsCol.AddRange(MyTextElement.ConvertTextToTextElement(TextToMatch, MatchCaseSensitive))
+            ' Each matching element returns the text elements of its matches; they are joined in collection order.
+            SplitTextElements.AddRange(MyTextElement.ConvertTextToTextElement(TextToMatch, MatchCaseSensitive))
         Next
-        Return CType(NewUnsplitTextElementsCol.ToArray(New WMLTextElement().GetType()), WMLTextElement())
+        Return CType(SplitTextElements.ToArray(GetType(WMLTextElement)), WMLTextElement())
     End Function
 
     Public Function ReplaceText(ByVal SearchText As String, ByVal ReplacementText As String, ByVal ReplaceOptions As Text.RegularExpressions.RegexOptions, ByVal MatchWholeWord As Boolean) As Integer Implements IWMLTextReplacer.ReplaceText
